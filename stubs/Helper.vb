@@ -53,7 +53,7 @@ Namespace Fennoren.Web.Help
             Return parts(2) & "/" & parts(1) & "/" & parts(0)
         End Function
 
-        Public Shared Sub AddParameter(cmd As DbCommand, name As String, value As Object)
+        Friend Shared Sub AddParameter(cmd As DbCommand, name As String, value As Object)
             Dim param As DbParameter = cmd.CreateParameter()
             param.ParameterName = name
             param.Value = value

@@ -36,7 +36,10 @@ Public Class AltaLinTests
             con.Open()
             Dim cmd = con.CreateCommand()
             cmd.CommandText = sql
-            Helper.AddParameter(cmd, "p0", value)
+            Dim param = cmd.CreateParameter()
+            param.ParameterName = "p0"
+            param.Value = value
+            cmd.Parameters.Add(param)
             cmd.ExecuteNonQuery()
         End Using
     End Sub
