@@ -26,9 +26,7 @@ Namespace Fennoren.Web.Help
                     Dim cmd As DbCommand = con.CreateCommand()
                     cmd.CommandType = CommandType.StoredProcedure
                     cmd.CommandText = procedureName
-                    Dim param As DbParameter = cmd.CreateParameter()
-                    param.Value = value
-                    cmd.Parameters.Add(param)
+                    AddParameter(cmd, "", value)
                     Return Convert.ToString(cmd.ExecuteScalar())
                 End Using
             Catch ex As DbException
