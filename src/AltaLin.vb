@@ -44,7 +44,7 @@ Implements IBillPrint
     Dim alignStr As String
     Dim TransXMLNode As XmlNode
     Dim s3 As String = "", billNo As String
-    Dim Con As DbConnection, CreditAmt As Double = 0.0
+    Dim Con As DbConnection = Nothing, CreditAmt As Double = 0.0
     Dim S1, S2 As String
     Dim PrnDtXML As XmlDocument, PrnDtlXML As XmlDocument
     Dim DisAmount As Double = 0.0
@@ -224,9 +224,9 @@ Implements IBillPrint
             End If
             outStream.WriteLine("")
             printTxt = "Date"
-            ' The "/" in the format string is the culture's date separator. The split below relies
-            ' on it rendering as "/" in order to rebuild yyyy-MM-dd for DateFormatYMD2DMY.
-            Dim transdate As String = Print_TransactionDate.ToString("yyyy/MM/dd")
+            ' The "/" in the format string is quoted, so it stays "/" whatever the culture's date
+            ' separator. The split below relies on it to rebuild yyyy-MM-dd for DateFormatYMD2DMY.
+            Dim transdate As String = Print_TransactionDate.ToString("yyyy'/'MM'/'dd")
             Dim date_Right As String = transdate.Split("/")(0) + "-" + transdate.Split("/")(1) + "-" + transdate.Split("/")(2)
             textLineBuilder = New StringBuilder()
             If TransXMLNode.Attributes("TransId").Value = 2 Then
@@ -303,13 +303,13 @@ Implements IBillPrint
                 SIVNo = SIVNo + 1
                 disAmt = Val(node1.Attributes("PDiscountAmt").Value)
                 If Val(node1.Attributes("Quantity").Value) > 0 Then
-                    sAmt += node1.Attributes("Amount").Value + disAmt
+                    sAmt += XmlConvert.ToDouble(node1.Attributes("Amount").Value) + disAmt
                     PosQty = PosQty + Val(node1.Attributes("Quantity").Value)
                     ProdDisAmt = ProdDisAmt + Val(node1.Attributes("Discount").Value)
                     ' Total Amount is rebuilt as MRP × Quantity − ProductLevelDiscount over
                     ' positive-quantity lines only. For example, MRP 120, Qty 2 and discount 15
                     ' give 225. Zero-quantity lines add to no total.
-                    MrpCreditTot += (node1.Attributes("MRP").Value * node1.Attributes("Quantity").Value) - node1.Attributes("ProductLevelDiscount").Value
+                    MrpCreditTot += (XmlConvert.ToDouble(node1.Attributes("MRP").Value) * XmlConvert.ToDouble(node1.Attributes("Quantity").Value)) - XmlConvert.ToDouble(node1.Attributes("ProductLevelDiscount").Value)
                 End If
                 ' Negative-quantity lines add Amount plus PDiscountAmt to the credit total
                 ' instead.
@@ -326,9 +326,10 @@ Implements IBillPrint
                 ItemBuild.Append(Strings.Left(node1.Attributes("ProductName").Value.PadRight(18), 18) & " ")
                 ItemBuild.Append(node1.Attributes("MRP").Value.PadLeft(7) & " ")
                 ItemBuild.Append(node1.Attributes("Quantity").Value.PadLeft(4) & " ")
-                ' The attribute strings are converted to numbers implicitly. A non-numeric MRP,
-                ' Quantity or ProductLevelDiscount throws and is reported under "ProductDetail".
-                ItemBuild.Append(CStr(node1.Attributes("MRP").Value * node1.Attributes("Quantity").Value - node1.Attributes("ProductLevelDiscount").Value).PadLeft(8))
+                ' The attribute strings are read as XML numbers, whatever the culture's decimal
+                ' separator. A non-numeric MRP, Quantity or ProductLevelDiscount throws and is
+                ' reported under "ProductDetail".
+                ItemBuild.Append(CStr(XmlConvert.ToDouble(node1.Attributes("MRP").Value) * XmlConvert.ToDouble(node1.Attributes("Quantity").Value) - XmlConvert.ToDouble(node1.Attributes("ProductLevelDiscount").Value)).PadLeft(8))
                 outStream.WriteLine(ItemBuild.ToString)
 
                 ItemBuild = New StringBuilder
@@ -476,6 +477,7 @@ Implements IBillPrint
             ' further work.
             If outStream IsNot Nothing Then outStream.Close()
             If fs IsNot Nothing Then fs.Close()
+            If Con IsNot Nothing Then Con.Close()
         End Try
         Return errMsg
 

@@ -61,6 +61,33 @@ Public Class AltaLinTests
     End Sub
 
     <Fact>
+    Public Sub PrintsDateAndAmountsUnderGermanCulture()
+        ' German writes dates with "." and decimals with ",". The culture is the thread's, so the bill is printed
+        ' here, outside a web request, where it stops at the terms after the date and the items.
+        Dim serverCulture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Dim bill As New AltaLin With {.StoreCode = 1, .TransactionSeries = "A", .TransactionNumber = 125, .TransactionDate = New Date(2026, 12, 1), .Type = "Bill", .FilePath = PrintFolder}
+            Assert.EndsWith("Error Check :FLast", bill.CreatePrint())
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = serverCulture
+        End Try
+        Dim lines = Receipt("A125")
+        Assert.Contains("Bill No: A125         Dt: 01/12/2026-10:42", lines)
+        Assert.Contains("Cotton Shirt        120.00    2      225", lines)
+        Assert.Contains("            Total Amount :        430,50", lines)
+    End Sub
+
+    <Fact>
+    Public Sub ClosesConnectionOfEachPrint()
+        ' One application prints more bills than the 100 connections that the pool and the server allow.
+        Dim host As BillHost = ApplicationHost.CreateApplicationHost(GetType(BillHost), "/", WebFolder)
+        For i = 1 To 101
+            Assert.Equal("1", host.Print({"1", "A", "125", BillDate, "Reprint", PrintFolder}))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub PrintsCopyWithoutCashDrawer()
         Assert.Equal("1", Print("A", "125", BillDate, "Reprint"))
         Dim lines = Receipt("A125")
