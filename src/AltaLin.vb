@@ -60,8 +60,8 @@ Implements IBillPrint
     Dim BrandName As String = ""
     Dim B2bModeFlag As Boolean = False
     Dim Result As String
-    Dim TransNode As XmlNode
-    Dim PrnRep As XmlDocument
+    Dim StoreNode As XmlNode
+    Dim StoreXML As XmlDocument
     Dim TermsFilePath As String = ""
     Dim termsArr() As String
     Dim PrintType As String = ""
@@ -126,9 +126,9 @@ Implements IBillPrint
             ' Any result without store details XML is treated as error text and thrown with the
             ' procedure name.
             If Result.Contains("<StoreDetails>") Then
-                PrnRep = New XmlDocument()
-                PrnRep.LoadXml(Result)
-                TransNode = PrnRep.DocumentElement.SelectSingleNode("//StoreDetails/Store")
+                StoreXML = New XmlDocument()
+                StoreXML.LoadXml(Result)
+                StoreNode = StoreXML.DocumentElement.SelectSingleNode("//StoreDetails/Store")
             Else
                 Throw New ApplicationException(Result + " - ssp_GetStoreDetails4PrintOut")
             End If
@@ -137,8 +137,8 @@ Implements IBillPrint
             ' so a failure shows where the receipt stopped.
             printTxt = "ClientName"
 
-            If TransNode.Attributes("StoreBrandName").Value <> String.Empty Then
-                BrandName = TransNode.Attributes("StoreBrandName").Value
+            If StoreNode.Attributes("StoreBrandName").Value <> String.Empty Then
+                BrandName = StoreNode.Attributes("StoreBrandName").Value
             Else
                 ' Falls back to the client name when the store has no brand name.
                 BrandName = Setup.GetClientName(Con)
@@ -165,14 +165,14 @@ Implements IBillPrint
 
             printTxt = "Address"
             textLineBuilder = New StringBuilder()
-            If TransNode.Attributes("Address1").Value <> "" Then
-                textLineBuilder.Append(TransNode.Attributes("Address1").Value)
+            If StoreNode.Attributes("Address1").Value <> "" Then
+                textLineBuilder.Append(StoreNode.Attributes("Address1").Value)
             End If
-            If TransNode.Attributes("Address2").Value <> "" Then
-                textLineBuilder.Append("," & TransNode.Attributes("Address2").Value)
+            If StoreNode.Attributes("Address2").Value <> "" Then
+                textLineBuilder.Append("," & StoreNode.Attributes("Address2").Value)
             End If
-            If TransNode.Attributes("Address3").Value <> "" Then
-                textLineBuilder.Append("," & TransNode.Attributes("Address3").Value)
+            If StoreNode.Attributes("Address3").Value <> "" Then
+                textLineBuilder.Append("," & StoreNode.Attributes("Address3").Value)
             End If
             ' Centres by padding to LineLen/2 + length/2. VB "/" gives a Double, which is rounded
             ' to the nearest even integer when passed as the width. For example, a 15-character
@@ -184,29 +184,29 @@ Implements IBillPrint
             textLineBuilder = New StringBuilder()
             ' City is compared as a number. A value of 0 omits the city name, and a non-numeric
             ' value throws.
-            If TransNode.Attributes("City").Value <> 0 Then
-                textLineBuilder.Append(TransNode.Attributes("CityName").Value)
+            If StoreNode.Attributes("City").Value <> 0 Then
+                textLineBuilder.Append(StoreNode.Attributes("CityName").Value)
             End If
-            If TransNode.Attributes("Pincode").Value <> "" Then
-                textLineBuilder.Append(" " + TransNode.Attributes("Pincode").Value)
+            If StoreNode.Attributes("Pincode").Value <> "" Then
+                textLineBuilder.Append(" " + StoreNode.Attributes("Pincode").Value)
             End If
             outStream.WriteLine(textLineBuilder.ToString().PadLeft(LineLen / 2 + textLineBuilder.ToString().Length / 2))
 
             printTxt = "LandLine"
             textLineBuilder = New StringBuilder()
-            If TransNode.Attributes("LandLine").Value <> "" Then textLineBuilder.Append("PH: " & TransNode.Attributes("LandLine").Value)
+            If StoreNode.Attributes("LandLine").Value <> "" Then textLineBuilder.Append("PH: " & StoreNode.Attributes("LandLine").Value)
             ' This line and the tax-number line are cut to LineLen after centring. The address and
             ' city lines are not.
             outStream.WriteLine(Strings.Left(textLineBuilder.ToString().PadLeft(LineLen / 2 + textLineBuilder.ToString().Length / 2), LineLen))
 
             printTxt = "TINNumber"
             textLineBuilder = New StringBuilder()
-            If TransNode.Attributes("TINNumber").Value <> "" Then
+            If StoreNode.Attributes("TINNumber").Value <> "" Then
                 ' Only the first comma-separated TIN is printed.
-                textLineBuilder.Append("TIN No: " + TransNode.Attributes("TINNumber").Value.Split(",")(0))
+                textLineBuilder.Append("TIN No: " + StoreNode.Attributes("TINNumber").Value.Split(",")(0))
             End If
-            If TransNode.Attributes("CSTNumber").Value <> "" Then
-                textLineBuilder.Append("CST No: " + TransNode.Attributes("CSTNumber").Value)
+            If StoreNode.Attributes("CSTNumber").Value <> "" Then
+                textLineBuilder.Append("CST No: " + StoreNode.Attributes("CSTNumber").Value)
             End If
             outStream.WriteLine(Strings.Left(textLineBuilder.ToString.PadLeft(LineLen / 2 + textLineBuilder.ToString.Length / 2), LineLen))
 
