@@ -87,10 +87,8 @@ Implements IBillPrint
                 Type = "EstimateCopy"
             End If
             Dim PrintData As New Hashtable
-            Dim TerminalStr As String
-            ' TerminalStr holds the store code. The item header, footer and signature lookups
-            ' receive that value.
-            TerminalStr = Print_StoreCode
+            Dim StoreCodeStr As String
+            StoreCodeStr = Print_StoreCode
 
             Con = Helper.GetConnection()
             Con.Open()
@@ -292,7 +290,7 @@ Implements IBillPrint
             Next
             outStream.WriteLine()
             printTxt = "BillPrintHelper"
-            s3 = BillPrintHelper.GetBillItemHeader(TerminalStr, Con)
+            s3 = BillPrintHelper.GetBillItemHeader(StoreCodeStr, Con)
             If s3 <> "" Then
                 outStream.WriteLine(s3)
                 outStream.WriteLine("")
@@ -347,7 +345,7 @@ Implements IBillPrint
             Next
             printTxt = "Footer"
             outStream.WriteLine()
-            s3 = BillPrintHelper.GetBillItemFooter(TerminalStr, Con)
+            s3 = BillPrintHelper.GetBillItemFooter(StoreCodeStr, Con)
             If s3 <> "" Then outStream.WriteLine(s3)
 
             For z1 = 1 To LineLen
@@ -390,9 +388,9 @@ Implements IBillPrint
 
             printTxt = "FooterLast"
             outStream.WriteLine()
-            s3 = BillPrintHelper.GetSignatureText(TerminalStr, Con)
+            s3 = BillPrintHelper.GetSignatureText(StoreCodeStr, Con)
             If s3 <> "" Then
-                alignStr = BillPrintHelper.GetSignatureAlignment(TerminalStr, Con)
+                alignStr = BillPrintHelper.GetSignatureAlignment(StoreCodeStr, Con)
                 ' "1" centres the signature, "2" right-aligns it to LineLen, and any other value
                 ' prints it left-aligned.
                 If alignStr = "1" Then
@@ -404,12 +402,12 @@ Implements IBillPrint
                 End If
             End If
 
-            s3 = BillPrintHelper.GetBillFooterMessage1(TerminalStr, Con)
+            s3 = BillPrintHelper.GetBillFooterMessage1(StoreCodeStr, Con)
             ' Footer messages are trimmed and padded to LineLen. Longer ones are not cut.
             If s3 <> "" Then outStream.WriteLine(s3.Trim().PadRight(LineLen))
-            s3 = BillPrintHelper.GetBillFooterMessage2(TerminalStr, Con)
+            s3 = BillPrintHelper.GetBillFooterMessage2(StoreCodeStr, Con)
             If s3 <> "" Then outStream.WriteLine(s3.Trim().PadRight(LineLen))
-            s3 = BillPrintHelper.GetBillFooterMessage3(TerminalStr, Con)
+            s3 = BillPrintHelper.GetBillFooterMessage3(StoreCodeStr, Con)
             If s3 <> "" Then outStream.WriteLine(s3.Trim().PadRight(LineLen))
 
             For j2 = 1 To 2
