@@ -58,7 +58,7 @@ Implements IBillPrint
     Dim ProdDetNodes As XmlNodeList
     Dim errMsg As String = "1"
     Dim BrandName As String = ""
-    Dim B2bModeFlag As Boolean = False
+    Dim DiscountModeFlag As Boolean = False
     Dim Result As String
     Dim StoreNode As XmlNode
     Dim StoreXML As XmlDocument
@@ -111,7 +111,7 @@ Implements IBillPrint
             ' match. One discounted product switches the whole receipt into discount mode, which
             ' adds the Disc header and a per-item discount figure.
             ProdDetNodes = PrnDtlXML.DocumentElement.SelectNodes("//BillInfo/Product[@PDiscountAmt>0]")
-            If ProdDetNodes.Count > 0 Then B2bModeFlag = True
+            If ProdDetNodes.Count > 0 Then DiscountModeFlag = True
 
             ProdDetNodes = PrnDtlXML.DocumentElement.SelectNodes("//BillInfo/Product")
             printFileName = Print_FilePath + "\" + billNo + ".txt"
@@ -282,7 +282,7 @@ Implements IBillPrint
             printTxt = "TableDetail"
 
             sizeStr += " Size".PadLeft(0)
-            If B2bModeFlag Then sizeStr += " Disc".PadLeft(8)
+            If DiscountModeFlag Then sizeStr += " Disc".PadLeft(8)
             outStream.WriteLine(sizeStr)
 
             For z = 1 To LineLen
@@ -333,7 +333,7 @@ Implements IBillPrint
                 ItemBuild = New StringBuilder
                 ' Attribute1 fills the size column, cut to 3 characters after the leading space.
                 ItemBuild.Append(Strings.Left(" " + node1.Attributes("Attribute1").Value, 4))
-                If B2bModeFlag Then ItemBuild.Append(CStr(Val(node1.Attributes("ProductLevelDiscount").Value)).PadLeft(12))
+                If DiscountModeFlag Then ItemBuild.Append(CStr(Val(node1.Attributes("ProductLevelDiscount").Value)).PadLeft(12))
                 DisAmount = DisAmount + Val(node1.Attributes("Discount").Value)
                 outStream.WriteLine(ItemBuild.ToString())
 
