@@ -69,7 +69,7 @@ Implements IBillPrint
     Dim ProdDisAmt As Integer = 0, PosQty As Integer = 0
     Dim LineLen As Integer = 40
     Dim Cashdrawer As String = ""
-    Dim CashTxt As String, CashdrawerFileName As String
+    Dim CashTxt As String
         Dim xmlDoc As New XmlDocument()
 
         Try
@@ -151,7 +151,6 @@ Implements IBillPrint
                     If Helper.GetOptionValue(2, 154, Print_StoreCode, Con, Nothing) = 0 Then
                         Cashdrawer = Helper.GetOptionValue(2, 92, Print_StoreCode, Con, Nothing)
                         If Cashdrawer <> "" Then
-                            CashTxt = Nothing
                             CashTxt = BillPrintHelper.GetCashDrawerSeq(Cashdrawer)
                             outStream.WriteLine(CashTxt)
                         End If
@@ -460,9 +459,8 @@ Implements IBillPrint
                     If Helper.GetOptionValue(2, 154, Print_StoreCode, Con, Nothing) = 1 Then
                         Cashdrawer = Helper.GetOptionValue(2, 92, Print_StoreCode, Con, Nothing)
                         If Cashdrawer <> "" Then
-                            CashdrawerFileName = Nothing
-                            CashdrawerFileName = BillPrintHelper.GetCashDrawerSeq(Cashdrawer)
-                            outStream.WriteLine(CashdrawerFileName)
+                            CashTxt = BillPrintHelper.GetCashDrawerSeq(Cashdrawer)
+                            outStream.WriteLine(CashTxt)
                         End If
                     End If
                 End If
