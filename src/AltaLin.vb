@@ -87,8 +87,6 @@ Implements IBillPrint
                 Type = "EstimateCopy"
             End If
             Dim PrintData As New Hashtable
-            Dim StoreCodeStr As String
-            StoreCodeStr = Print_StoreCode
 
             Con = Helper.GetConnection()
             Con.Open()
@@ -289,7 +287,7 @@ Implements IBillPrint
             Next
             outStream.WriteLine()
             printTxt = "BillPrintHelper"
-            s3 = BillPrintHelper.GetBillItemHeader(StoreCodeStr, Con)
+            s3 = BillPrintHelper.GetBillItemHeader(Print_StoreCode, Con)
             If s3 <> "" Then
                 outStream.WriteLine(s3)
                 outStream.WriteLine("")
@@ -344,7 +342,7 @@ Implements IBillPrint
             Next
             printTxt = "Footer"
             outStream.WriteLine()
-            s3 = BillPrintHelper.GetBillItemFooter(StoreCodeStr, Con)
+            s3 = BillPrintHelper.GetBillItemFooter(Print_StoreCode, Con)
             If s3 <> "" Then outStream.WriteLine(s3)
 
             For z1 = 1 To LineLen
@@ -387,9 +385,9 @@ Implements IBillPrint
 
             printTxt = "FooterLast"
             outStream.WriteLine()
-            s3 = BillPrintHelper.GetSignatureText(StoreCodeStr, Con)
+            s3 = BillPrintHelper.GetSignatureText(Print_StoreCode, Con)
             If s3 <> "" Then
-                alignStr = BillPrintHelper.GetSignatureAlignment(StoreCodeStr, Con)
+                alignStr = BillPrintHelper.GetSignatureAlignment(Print_StoreCode, Con)
                 ' "1" centres the signature, "2" right-aligns it to LineLen, and any other value
                 ' prints it left-aligned.
                 If alignStr = "1" Then
@@ -401,12 +399,12 @@ Implements IBillPrint
                 End If
             End If
 
-            s3 = BillPrintHelper.GetBillFooterMessage1(StoreCodeStr, Con)
+            s3 = BillPrintHelper.GetBillFooterMessage1(Print_StoreCode, Con)
             ' Footer messages are trimmed and padded to LineLen. Longer ones are not cut.
             If s3 <> "" Then outStream.WriteLine(s3.Trim().PadRight(LineLen))
-            s3 = BillPrintHelper.GetBillFooterMessage2(StoreCodeStr, Con)
+            s3 = BillPrintHelper.GetBillFooterMessage2(Print_StoreCode, Con)
             If s3 <> "" Then outStream.WriteLine(s3.Trim().PadRight(LineLen))
-            s3 = BillPrintHelper.GetBillFooterMessage3(StoreCodeStr, Con)
+            s3 = BillPrintHelper.GetBillFooterMessage3(Print_StoreCode, Con)
             If s3 <> "" Then outStream.WriteLine(s3.Trim().PadRight(LineLen))
 
             For j2 = 1 To 2
